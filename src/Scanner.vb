@@ -244,7 +244,11 @@ Public Class Scanner
             For Each oFile In oFiles
 
                 ' The file name may be a wildcard pattern, and every match is reported.
-                oFiles2 = IO.Directory.GetFiles(oFolder, oFile, IO.SearchOption.TopDirectoryOnly)
+                Try
+                    oFiles2 = IO.Directory.GetFiles(oFolder, oFile, IO.SearchOption.TopDirectoryOnly)
+                Catch ex As Exception
+                    oFiles2 = New String() {}
+                End Try
                 For Each s As String In oFiles2
                     fi = FileVersionInfo.GetVersionInfo(s)
                     sVals.AppendLine("<pr>")

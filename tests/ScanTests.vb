@@ -88,9 +88,9 @@ Public Class ScanTests
         MyGlobal.SaveSetting(ENUM_SETTINGS.CustomFolders, Join({Path.Combine(mDir, "A") & "|R", Path.Combine(mDir, "B") & "|I",
             Path.Combine(mDir, "C") & "|F", Path.Combine(mDir, "D"), Path.Combine(mDir, "missing") & "|F"}, Chr(13)))
 
-        Dim oDoc As XmlDocument = Scan("<fhprograms><p id=""1""><fp><fn>*.dat</fn><pfloc>Vendor\App</pfloc></fp></p></fhprograms>")
+        Dim oDoc As XmlDocument = Scan("<fhprograms><p id=""1""><fp><fn>*.dat</fn><fn>sub\c*.dat</fn><pfloc>Vendor\App</pfloc></fp></p></fhprograms>")
 
-        Assert.Equal({"a.dat", "b.dat", "c.dat"}, FoundNames(oDoc))
+        Assert.Equal({"a.dat", "b.dat", "c.dat", "csub.dat"}, FoundNames(oDoc))
     End Sub
 
     <Fact>
