@@ -205,17 +205,17 @@ Public Class Scanner
         End Try
         Dim s As String, sVals As New StringBuilder, sVal As String
         sVals.AppendLine("<preg>")
-        sVals.AppendLine("<k hive=""" & sHive & """ key=""" & sKey & """>")
+        sVals.AppendLine("<k hive=""" & sHive & """ key=""" & HttpUtility.HtmlEncode(sKey) & """>")
         For Each s In sValues
             If s <> "" Then
                 Try
                     ' A missing value gives Nothing, which ends up as an empty element. Types CStr
                     ' cannot convert, such as binary arrays, throw and also give an empty element.
                     sVal = CStr(oKey.GetValue(s))
-                    sVals.AppendLine("<v name=""" & s & """>" & HttpUtility.HtmlEncode(sVal) & "</v>")
+                    sVals.AppendLine("<v name=""" & HttpUtility.HtmlEncode(s) & """>" & HttpUtility.HtmlEncode(sVal) & "</v>")
 
                 Catch ex As Exception
-                    sVals.AppendLine("<v name=""" & s & """></v>")
+                    sVals.AppendLine("<v name=""" & HttpUtility.HtmlEncode(s) & """></v>")
                 End Try
             End If
         Next

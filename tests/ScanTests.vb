@@ -58,12 +58,12 @@ Public Class ScanTests
         MakeFile("Prog1\bin\app.exe", "abc")
         MakeFile("Prog2\bin\app.exe", "abcdef")
         Environment.SetEnvironmentVariable("UDCTEST", mDir)
-        Using oKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\WellavioUDCTest")
+        Using oKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\WellavioUDC&Test")
             oKey.SetValue("Version", "2.5 & up")
         End Using
         Try
             Dim oDoc As XmlDocument = Scan("<fhprograms><p id=""5""><fp><fn>app.exe</fn><loc>%UDCTEST%\Prog*\bin</loc></fp>" &
-                "<reg><k hive=""hkcu"" key=""Software\WellavioUDCTest""><v name=""Version""/><v name=""Missing""/></k>" &
+                "<reg><k hive=""hkcu"" key=""Software\WellavioUDC&amp;Test""><v name=""Version""/><v name=""Missing &lt;&quot;&gt;""/></k>" &
                 "<k hive=""hkcu"" key=""Software\WellavioUDCNoKey""><v name=""Version""/></k><k hive=""hku"" key=""Software""><v name=""x""/></k></reg></p>" &
                 "<p id=""6""><fp><fn>none.exe</fn><loc>%UDCTEST%\Prog*\bin</loc></fp></p></fhprograms>")
 
@@ -71,10 +71,11 @@ Public Class ScanTests
             Assert.Equal({"5"}, oDoc.SelectNodes("/fhscan/p/@id").Cast(Of XmlNode).Select(Function(n) n.Value).ToArray)
             Assert.Equal({"3", "6"}, oDoc.SelectNodes("//pr/len").Cast(Of XmlNode).Select(Function(n) n.InnerText).OrderBy(Function(s) s).ToArray)
             Assert.Equal(1, oDoc.SelectNodes("//preg/k").Count)
+            Assert.Equal("Software\WellavioUDC&Test", oDoc.SelectSingleNode("//preg/k/@key").Value)
             Assert.Equal("2.5 & up", oDoc.SelectSingleNode("//preg/k/v[@name='Version']").InnerText)
-            Assert.Equal("", oDoc.SelectSingleNode("//preg/k/v[@name='Missing']").InnerText)
+            Assert.Equal("", oDoc.SelectSingleNode("//preg/k/v[@name='Missing <"">']").InnerText)
         Finally
-            Microsoft.Win32.Registry.CurrentUser.DeleteSubKey("Software\WellavioUDCTest")
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKey("Software\WellavioUDC&Test")
         End Try
     End Sub
 
