@@ -221,6 +221,7 @@ Public Class Scanner
         Next
         sVals.AppendLine("</k>")
         sVals.AppendLine("</preg>")
+        oKey.Close()
         Return sVals.ToString
     End Function
 
