@@ -239,7 +239,6 @@ Public Class Scanner
         ' Custom folders are searched for every file list, in addition to the program's own paths.
         oFolders.AddRange(mCustomFolders)
 
-        Dim oPath2 As New ArrayList
         Dim oFolder As String, oFiles2() As String, fi As FileVersionInfo
         For Each oFolder In oFolders
             For Each oFile In oFiles
@@ -278,8 +277,6 @@ Public Class Scanner
         If s <> "" Then
             Dim asciiEncoding As New ASCIIEncoding()
             Dim bArray As Byte() = asciiEncoding.GetBytes(s)
-            Dim z As Byte
-            z = 127 'Copyright
 
             For i As Integer = 0 To bArray.GetUpperBound(0)
                 ' Control characters below 32 become spaces. Non-ASCII characters were already
