@@ -358,10 +358,10 @@ Public Class Scanner
         ' EnumDisplayDevices needs cb set to the structure size before the call. With Ansi strings
         ' that is 4+32+128+4+128+128 = 424 bytes.
         dd.cb = Marshal.SizeOf(dd)
-        dd.DeviceName = New [String](Chr(0), 32)
-        dd.DeviceString = New [String](Chr(0), 128)
-        dd.DeviceID = New [String](Chr(0), 128)
-        dd.DeviceKey = New [String](Chr(0), 128)
+        dd.DeviceName = New String(Chr(0), 32)
+        dd.DeviceString = New String(Chr(0), 128)
+        dd.DeviceID = New String(Chr(0), 128)
+        dd.DeviceKey = New String(Chr(0), 128)
         Return dd
     End Function
 
