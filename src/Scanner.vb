@@ -285,8 +285,7 @@ Public Class Scanner
                     bArray(i) = 32
                 End If
             Next
-            s = HttpUtility.HtmlEncode(asciiEncoding.GetString(bArray))
-            Return s
+            Return HttpUtility.HtmlEncode(asciiEncoding.GetString(bArray))
         End If
         Return s
     End Function
@@ -368,7 +367,6 @@ Public Class Scanner
     Private Function GetGraphicsCards() As String()
         Try
             Dim oGFX As New ArrayList
-            Dim s As String
             Dim iDevNum As Integer = 0
             Dim dRet As Integer = 1
 
@@ -379,8 +377,7 @@ Public Class Scanner
                 dRet = EnumDisplayDevices(Nothing, iDevNum, dispdev, 0)
                 If 0 <> dRet Then
                     If dispdev.DeviceID <> "" Then
-                        s = dispdev.DeviceString.Trim
-                        oGFX.Add(s)
+                        oGFX.Add(dispdev.DeviceString.Trim)
                     End If
                     iDevNum += 1
                 End If
