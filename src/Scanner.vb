@@ -97,7 +97,7 @@ Public Class Scanner
                 sVal = ProcessProgram(oXML2)
 
                 If sVal.Length <> 0 Then
-                    sVals.Append(ProcessProgram(oXML2))
+                    sVals.Append(sVal)
                 End If
 
             Next
